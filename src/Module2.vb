@@ -1,0 +1,8 @@
+Module Module2
+
+    ''' <summary>
+    ''' Holds the base file name only, because Commit1 appends .dll and .tlb.
+    ''' </summary>
+    Public DLL_A_REGISTRAR As String
+
+End Module
