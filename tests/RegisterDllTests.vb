@@ -13,12 +13,12 @@ Public Class RegisterDllTests
             Environment.CurrentDirectory = folder
             DLL_A_REGISTRAR = "RegisterDllTest"
             Call New YourNamespace.RegisterDll().Commit1()
-            Dim tlb As String = IO.Path.Combine(folder, "RegisterDllTest.tlb")
-            Dim deadline As Date = Date.Now.AddSeconds(30)
-            While Not IO.File.Exists(tlb) AndAlso Date.Now < deadline
-                Threading.Thread.Sleep(100)
-            End While
-            Assert.True(IO.File.Exists(tlb))
+            Assert.True(IO.File.Exists(IO.Path.Combine(folder, "RegisterDllTest.tlb")))
+
+            ' A failed regasm run is not passed over as done.
+            DLL_A_REGISTRAR = "MissingRegisterDllTest"
+            Assert.Throws(Of ApplicationException)(Sub() Call New YourNamespace.RegisterDll().Commit1())
+            Assert.False(IO.File.Exists(IO.Path.Combine(folder, "MissingRegisterDllTest.tlb")))
         Finally
             Environment.CurrentDirectory = previous
         End Try
