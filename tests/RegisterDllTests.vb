@@ -21,6 +21,7 @@ Public Class RegisterDllTests
             Assert.False(IO.File.Exists(IO.Path.Combine(folder, "MissingRegisterDllTest.tlb")))
         Finally
             Environment.CurrentDirectory = previous
+            IO.Directory.Delete(folder, True)
         End Try
     End Sub
 
