@@ -1,4 +1,4 @@
-Module Module2
+Module RegistrationTarget
 
     ''' <summary>
     ''' Holds the base file name only, because Commit1 appends .dll and .tlb.
